@@ -1,0 +1,23 @@
+Namespace My.Resources
+
+    <Global.Microsoft.VisualBasic.HideModuleNameAttribute()> _
+    Friend Module Resources
+
+        Private resourceMan As Global.System.Resources.ResourceManager
+
+        Friend ReadOnly Property ResourceManager() As Global.System.Resources.ResourceManager
+            Get
+                If resourceMan Is Nothing Then
+                    resourceMan = New Global.System.Resources.ResourceManager("SendMailX.Resources", GetType(Resources).Assembly)
+                End If
+                Return resourceMan
+            End Get
+        End Property
+
+        Friend ReadOnly Property kbackgammon_engine() As System.Drawing.Bitmap
+            Get
+                Return CType(ResourceManager.GetObject("kbackgammon_engine"), System.Drawing.Bitmap)
+            End Get
+        End Property
+    End Module
+End Namespace

@@ -1,0 +1,31 @@
+Public Class IniTests
+
+    Public Sub New()
+        clsIni.Archivo = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".ini")
+    End Sub
+
+    <Fact>
+    Public Sub UnaLlaveSeLeeYSeReemplazaSinMirarMayusculas()
+        Assert.Equal("", clsIni.LeerIni("UsarOutlook"))
+        clsIni.GrabaIni("UsarOutLook", "True")
+        File.AppendAllText(clsIni.Archivo, "[Otra]" & vbLf & "UsarOutlook=No" & vbLf)
+        clsIni.GrabaIni("usaroutlook", "False")
+        Assert.Equal("False", clsIni.LeerIni("USAROUTLOOK"))
+        Assert.Equal("[Parametros]" & vbLf & "usaroutlook=False" & vbLf & "[Otra]" & vbLf & "UsarOutlook=No" & vbLf, File.ReadAllText(clsIni.Archivo))
+        Assert.Equal("", clsIni.LeerIni("Falta"))
+    End Sub
+
+    <Fact>
+    Public Sub LeerIniBooleanLeeSusValoresYDaElDefectoSiFalta()
+        Assert.True(clsIni.LeerIniBoolean("Falta", True))
+        Assert.False(clsIni.LeerIniBoolean("Falta", False))
+        For Each valor In {"True", "S", "1", "si"}
+            clsIni.GrabaIni("Llave", valor)
+            Assert.True(clsIni.LeerIniBoolean("Llave", False))
+        Next
+        For Each valor In {"False", "No", "0"}
+            clsIni.GrabaIni("Llave", valor)
+            Assert.False(clsIni.LeerIniBoolean("Llave", True))
+        Next
+    End Sub
+End Class

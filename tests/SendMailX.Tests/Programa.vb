@@ -1,0 +1,108 @@
+' Runs the built program as a user does: in a folder of its own, under the display that the test
+' command gives, with an SMTP server on 127.0.0.2:25 that keeps each mail in a Maildir.
+Public Class Servidores
+    Implements IDisposable
+
+    Private ReadOnly Smtp As Process
+
+    Public Sub New()
+        For Each d In {"tmp", "new", "cur"}
+            Directory.CreateDirectory(Path.Combine(Maildir, d))
+        Next
+        Smtp = Process.Start("/usr/bin/python3", "-m aiosmtpd -n -l 127.0.0.2:25 -c aiosmtpd.handlers.Mailbox " & Maildir)
+        Threading.Thread.Sleep(1500)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Smtp.Kill()
+    End Sub
+End Class
+
+<CollectionDefinition("Programa")>
+Public Class ProgramaCollection
+    Implements ICollectionFixture(Of Servidores)
+End Class
+
+Public Module Escritorio
+    Public ReadOnly Raiz As String = Path.Combine(Path.GetTempPath(), "SendMailX.Tests." & Process.GetCurrentProcess().Id)
+    Public ReadOnly Maildir As String = Path.Combine(Raiz, "Maildir")
+    Public ReadOnly Compilado As String = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType(Programa).Assembly.Location), "../../../../../src/bin/Debug/net48"))
+
+    Public Function Esperar(condicion As Func(Of Boolean), Optional segundos As Integer = 20) As Boolean
+        Dim fin = Now.AddSeconds(segundos)
+        Do Until condicion() OrElse Now > fin
+            Threading.Thread.Sleep(200)
+        Loop
+        Return condicion()
+    End Function
+
+    ' The raw text of each mail that reached the Maildir, headers (X-RcptTo among them) included.
+    Public Function Correos() As String()
+        Return Directory.GetFiles(Path.Combine(Maildir, "new")).Select(Function(f) File.ReadAllText(f)).ToArray()
+    End Function
+
+    Public Function Xdotool(argumentos As String) As String
+        Dim p = Process.Start(New ProcessStartInfo("xdotool", argumentos) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        Dim salida = p.StandardOutput.ReadToEnd()
+        p.WaitForExit()
+        Return salida
+    End Function
+
+    ' The windows whose name (a control's text under Mono) fits the pattern.
+    Public Function Ventanas(nombre As String) As String()
+        Return Xdotool("search --name """ & nombre & """").Split({vbLf}, StringSplitOptions.RemoveEmptyEntries)
+    End Function
+
+    Public Sub Pulsar(nombre As String, Optional x As Integer = 5)
+        Xdotool("mousemove --window " & Ventanas(nombre)(0) & " " & x & " 5 click 1")
+    End Sub
+
+    ' Types into the text box that stands x pixels right of the label: TextBoxes have no window name.
+    Public Sub Escribir(etiqueta As String, x As Integer, texto As String)
+        Pulsar(etiqueta, x)
+        Xdotool("key ctrl+a BackSpace type " & texto)
+    End Sub
+End Module
+
+' A copy of the built program with an INI of its own; Dispose ends what it started.
+Public Class Programa
+    Implements IDisposable
+
+    Public ReadOnly Carpeta As String = Path.Combine(Raiz, Guid.NewGuid().ToString("N"))
+    Private ReadOnly Procesos As New List(Of Process)
+
+    Public Sub New(ParamArray lineas() As String)
+        For Each f In Directory.GetFiles(Compilado, "*", SearchOption.AllDirectories)
+            Dim destino = Carpeta & f.Substring(Compilado.Length)
+            Directory.CreateDirectory(Path.GetDirectoryName(destino))
+            File.Copy(f, destino)
+        Next
+        File.WriteAllLines(Ini, New String() {"[Parametros]", "SMTP=127.0.0.2", "DetectarTabla=False", "Timer=1"}.Concat(lineas))
+        For Each f In Directory.GetFiles(Path.Combine(Maildir, "new"))
+            File.Delete(f)
+        Next
+    End Sub
+
+    Public ReadOnly Property Ini As String
+        Get
+            Return Path.Combine(Carpeta, "inis", "SendMailX.ini")
+        End Get
+    End Property
+
+    ' Starts SendMailX.exe and waits for its window, or for its end when it opens none.
+    Public Function Iniciar(Optional argumentos As String = "") As Process
+        Dim inicio As New ProcessStartInfo("mono", "SendMailX.exe " & argumentos) With {.WorkingDirectory = Carpeta, .UseShellExecute = False}
+        inicio.EnvironmentVariables("MONO_IOMAP") = "all"
+        Dim p = Process.Start(inicio)
+        Procesos.Add(p)
+        Esperar(Function() p.HasExited OrElse Ventanas("^Envio MAILS").Length > 0)
+        Return p
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        For Each p In Procesos.Where(Function(x) Not x.HasExited)
+            p.Kill()
+            p.WaitForExit()
+        Next
+    End Sub
+End Class
