@@ -234,7 +234,7 @@ Public Class frmSenderMail
                 Dim Exito As Boolean
                 Exito = False
 
-                Exito = EnviarMaiSM.clsSendMail.SendMail(From, To1, Asunto, Mensaje, txtUsuario.Text, txtClave.Text, txtSMTP.Text, Enviando & strFichero, "", "", CheckUsarOutlook.Checked)
+                Exito = EnviarMaiSM.clsSendMail.SendMail(From, To1, Asunto, Mensaje, txtUsuario.Text, txtClave.Text, txtSMTP.Text, Enviando & strFichero, CC, CCO, CheckUsarOutlook.Checked)
 
                 If Exito Then
                     Dim LaGuid As String
