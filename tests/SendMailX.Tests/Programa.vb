@@ -1,20 +1,23 @@
 ' Runs the built program as a user does: in a folder of its own, under the display that the test
-' command gives, with an SMTP server on 127.0.0.2:25 that keeps each mail in a Maildir.
+' command gives, with an SMTP server on 127.0.0.2:25 that keeps each mail in a Maildir and the
+' SQL Server stand-in on 127.0.0.1:14330 with the schema on a new database.
 Public Class Servidores
     Implements IDisposable
 
-    Private ReadOnly Smtp As Process
+    Private ReadOnly Smtp, SqlServer As Process
 
     Public Sub New()
         For Each d In {"tmp", "new", "cur"}
             Directory.CreateDirectory(Path.Combine(Maildir, d))
         Next
         Smtp = Process.Start("/usr/bin/python3", "-m aiosmtpd -n -l 127.0.0.2:25 -c aiosmtpd.handlers.Mailbox " & Maildir)
+        SqlServer = Process.Start("mono", String.Format("{0}/SqlServer.exe 14330 {1}/SendMailX.db {2}/../../../SendMailX.sql", Path.GetDirectoryName(GetType(Programa).Assembly.Location), Raiz, Compilado))
         Threading.Thread.Sleep(1500)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Smtp.Kill()
+        SqlServer.Kill()
     End Sub
 End Class
 
@@ -39,6 +42,19 @@ Public Module Escritorio
     ' The raw text of each mail that reached the Maildir, headers (X-RcptTo among them) included.
     Public Function Correos() As String()
         Return Directory.GetFiles(Path.Combine(Maildir, "new")).Select(Function(f) File.ReadAllText(f)).ToArray()
+    End Function
+
+    Public Const Provider As String = "Data Source=127.0.0.1,14330;User ID=sa;Password=sa"
+
+    ' Runs new SQL on the stand-in, the values as parameters @p0, @p1...
+    Public Function Sql(consulta As String, ParamArray valores() As Object) As Object
+        Using conexion As New SqlClient.SqlConnection(Provider), comando As New SqlClient.SqlCommand(consulta, conexion)
+            For i = 0 To valores.Length - 1
+                comando.Parameters.AddWithValue("@p" & i, If(valores(i), DBNull.Value))
+            Next
+            conexion.Open()
+            Return comando.ExecuteScalar()
+        End Using
     End Function
 
     Public Function Xdotool(argumentos As String) As String
@@ -77,7 +93,7 @@ Public Class Programa
             Directory.CreateDirectory(Path.GetDirectoryName(destino))
             File.Copy(f, destino)
         Next
-        File.WriteAllLines(Ini, New String() {"[Parametros]", "SMTP=127.0.0.2", "DetectarTabla=False", "Timer=1"}.Concat(lineas))
+        File.WriteAllLines(Ini, New String() {"[Parametros]"}.Concat(lineas).Concat({"SMTP=127.0.0.2", "DetectarTabla=False", "Timer=1"}))
         For Each f In Directory.GetFiles(Path.Combine(Maildir, "new"))
             File.Delete(f)
         Next
