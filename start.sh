@@ -1,11 +1,14 @@
 #!/bin/sh
 # Builds SendMailX and starts it with what it needs on this machine: an SMTP server on
 # 127.0.0.1:25 that keeps each mail in ./Maildir, the SQL Server stand-in on 127.0.0.1:1433 with
-# the schema on ./SendMailX.db, and a virtual display where there is none.
+# the schema on ./SendMailX.db, the Outlook and Excel stand-ins beside the exe, and a virtual
+# display where there is none.
 set -e
 cd "$(dirname "$0")"
 dotnet build src/SendMailX.vbproj
 dotnet build stubs/SqlServer/SqlServer.vbproj
+dotnet build stubs/Office/Office.vbproj
+cp stubs/Office/bin/Debug/net48/Office.dll src/bin/Debug/net48/
 mkdir -p Maildir/tmp Maildir/new Maildir/cur
 /usr/bin/python3 -m aiosmtpd -n -l 127.0.0.1:25 -c aiosmtpd.handlers.Mailbox Maildir &
 smtp=$!

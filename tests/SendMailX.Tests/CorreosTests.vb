@@ -1,15 +1,7 @@
 <Collection("Programa")>
 Public Class CorreosTests
 
-    ' Drops X.mailto (key:value lines after the attachment and final folder lines) with X.txt in Envios\.
-    Private Shared Sub Dejar(programa As Programa, nombre As String, ParamArray lineas() As String)
-        Dim envios = Path.Combine(programa.Carpeta, "Envios")
-        Directory.CreateDirectory(envios)
-        File.WriteAllText(Path.Combine(envios, nombre & ".txt"), "adjunto " & nombre)
-        File.WriteAllLines(Path.Combine(envios, nombre & ".mailto"), New String() {"Fichero:" & nombre & ".txt", "CarpetaFinal:"}.Concat(lineas))
-    End Sub
-
-    Private Shared Function Ficheros(programa As Programa, carpeta As String) As String()
+    Public Shared Function Ficheros(programa As Programa, carpeta As String) As String()
         Dim ruta = Path.Combine(programa.Carpeta, carpeta)
         Return If(Directory.Exists(ruta), Directory.GetFiles(ruta).Select(Function(f) Path.GetFileName(f)).ToArray(), {})
     End Function
@@ -21,7 +13,7 @@ Public Class CorreosTests
     <Fact>
     Public Sub UnMailtoSaleConSuAdjuntoYCopiaYQuedaEnEnviado()
         Using programa As New Programa("EnviarMailAdmin=False")
-            Dejar(programa, "uno", "From:de@localhost", "para@localhost", "Asunto:Re: hola", "CC:copia@localhost", "CCO:", "", "", "", "Mensaje:<b>Cuerpo</b>")
+            programa.Dejar("uno", "From:de@localhost", "para@localhost", "Asunto:Re: hola", "CC:copia@localhost", "CCO:", "", "", "", "Mensaje:<b>Cuerpo</b>")
             programa.Iniciar()
             Assert.True(Esperar(Function() Ficheros(programa, "Enviado").Length = 2))
             Dim correo = Assert.Single(Correos())
@@ -37,7 +29,7 @@ Public Class CorreosTests
     <Fact>
     Public Sub UnMailtoConMalaDireccionAcabaEnFallidosConSuError()
         Using programa As New Programa("EnviarMailAdmin=False")
-            Dejar(programa, "dos", "From:de@localhost", "To:no es una direccion", "Asunto:Mal", "CC:", "CCO:", "", "", "", "Mensaje:x")
+            programa.Dejar("dos", "From:de@localhost", "To:no es una direccion", "Asunto:Mal", "CC:", "CCO:", "", "", "", "Mensaje:x")
             programa.Iniciar()
             Assert.True(Esperar(Function() Ficheros(programa, "Fallidos").Length = 2))
             Assert.Equal({"dos.mailto", "dos.txt"}, Ficheros(programa, "Fallidos").OrderBy(Function(f) f))

@@ -93,6 +93,7 @@ Public Class Programa
             Directory.CreateDirectory(Path.GetDirectoryName(destino))
             File.Copy(f, destino)
         Next
+        File.Copy(Path.Combine(Path.GetDirectoryName(GetType(Programa).Assembly.Location), "Office.dll"), Path.Combine(Carpeta, "Office.dll"))
         File.WriteAllLines(Ini, New String() {"[Parametros]"}.Concat(lineas).Concat({"SMTP=127.0.0.2", "DetectarTabla=False", "Timer=1"}))
         For Each f In Directory.GetFiles(Path.Combine(Maildir, "new"))
             File.Delete(f)
@@ -104,6 +105,15 @@ Public Class Programa
             Return Path.Combine(Carpeta, "inis", "SendMailX.ini")
         End Get
     End Property
+
+    ' Drops X.mailto (key:value lines after the attachment and final folder lines, ending in CR LF
+    ' as on Windows) with its attachment X.txt in Envios\.
+    Public Sub Dejar(nombre As String, ParamArray lineas() As String)
+        Dim envios = Path.Combine(Carpeta, "Envios")
+        Directory.CreateDirectory(envios)
+        File.WriteAllText(Path.Combine(envios, nombre & ".txt"), "adjunto " & nombre)
+        File.WriteAllText(Path.Combine(envios, nombre & ".mailto"), String.Join(vbCrLf, New String() {"Fichero:" & nombre & ".txt", "CarpetaFinal:"}.Concat(lineas)))
+    End Sub
 
     ' Starts SendMailX.exe and waits for its window, or for its end when it opens none.
     Public Function Iniciar(Optional argumentos As String = "") As Process
