@@ -316,6 +316,10 @@ Public Class frmSenderMail
 
     End Sub
 
+    Private Sub ListView1_ColumnClick(ByVal sender As Object, ByVal e As System.Windows.Forms.ColumnClickEventArgs) Handles ListView1.ColumnClick
+        ListView1.ListViewItemSorter = New ListViewItemComparer(e.Column)
+    End Sub
+
     Private Sub CargarCabeceraLW()
         Cuantos = 0
         ErrInLw = 0

@@ -6,7 +6,7 @@ Public Class CorreosTests
         Return If(Directory.Exists(ruta), Directory.GetFiles(ruta).Select(Function(f) Path.GetFileName(f)).ToArray(), {})
     End Function
 
-    Private Shared Function Log(programa As Programa) As String
+    Public Shared Function Log(programa As Programa) As String
         Return File.ReadAllText(Path.Combine(programa.Carpeta, "Logs", Format(Now, "yyyyMMdd") & ".log"))
     End Function
 

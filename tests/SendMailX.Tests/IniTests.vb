@@ -16,16 +16,12 @@ Public Class IniTests
     End Sub
 
     <Fact>
-    Public Sub LeerIniBooleanLeeSusValoresYDaElDefectoSiFalta()
+    Public Sub LeerIniBooleanDaElDefectoSiFaltaOEstaEnBlanco()
         Assert.True(clsIni.LeerIniBoolean("Falta", True))
         Assert.False(clsIni.LeerIniBoolean("Falta", False))
-        For Each valor In {"True", "S", "1", "si"}
-            clsIni.GrabaIni("Llave", valor)
-            Assert.True(clsIni.LeerIniBoolean("Llave", False))
-        Next
-        For Each valor In {"False", "No", "0"}
-            clsIni.GrabaIni("Llave", valor)
-            Assert.False(clsIni.LeerIniBoolean("Llave", True))
-        Next
+        clsIni.GrabaIni("Llave", "")
+        Assert.True(clsIni.LeerIniBoolean("Llave", True))
+        clsIni.GrabaIni("Llave", "Si")
+        Assert.True(clsIni.LeerIniBoolean("Llave", False))
     End Sub
 End Class

@@ -88,12 +88,11 @@ Public Class Programa
     Private ReadOnly Procesos As New List(Of Process)
 
     Public Sub New(ParamArray lineas() As String)
-        For Each f In Directory.GetFiles(Compilado, "*", SearchOption.AllDirectories)
-            Dim destino = Carpeta & f.Substring(Compilado.Length)
-            Directory.CreateDirectory(Path.GetDirectoryName(destino))
-            File.Copy(f, destino)
+        Directory.CreateDirectory(Path.Combine(Carpeta, "inis"))
+        For Each f In Directory.GetFiles(Compilado)
+            File.Copy(f, Path.Combine(Carpeta, Path.GetFileName(f)))
         Next
-        File.Copy(Path.Combine(Path.GetDirectoryName(GetType(Programa).Assembly.Location), "Office.dll"), Path.Combine(Carpeta, "Office.dll"))
+        File.Copy(Path.Combine(Path.GetDirectoryName(GetType(Programa).Assembly.Location), "Office.dll"), Path.Combine(Carpeta, "Office.dll"), True)
         File.WriteAllLines(Ini, New String() {"[Parametros]"}.Concat(lineas).Concat({"SMTP=127.0.0.2", "DetectarTabla=False", "Timer=1"}))
         For Each f In Directory.GetFiles(Path.Combine(Maildir, "new"))
             File.Delete(f)
@@ -117,12 +116,17 @@ Public Class Programa
 
     ' Starts SendMailX.exe and waits for its window, or for its end when it opens none.
     Public Function Iniciar(Optional argumentos As String = "") As Process
-        Dim inicio As New ProcessStartInfo("mono", "SendMailX.exe " & argumentos) With {.WorkingDirectory = Carpeta, .UseShellExecute = False}
-        inicio.EnvironmentVariables("MONO_IOMAP") = "all"
-        Dim p = Process.Start(inicio)
-        Procesos.Add(p)
+        Dim p = Ejecutar("mono", "SendMailX.exe " & argumentos)
         Esperar(Function() p.HasExited OrElse Ventanas("^Envio MAILS").Length > 0)
         Return p
+    End Function
+
+    ' Starts a program in the folder, to be ended with the test.
+    Public Function Ejecutar(archivo As String, argumentos As String) As Process
+        Dim inicio As New ProcessStartInfo(archivo, argumentos) With {.WorkingDirectory = Carpeta, .UseShellExecute = False}
+        inicio.EnvironmentVariables("MONO_IOMAP") = "all"
+        Procesos.Add(Process.Start(inicio))
+        Return Procesos.Last
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose

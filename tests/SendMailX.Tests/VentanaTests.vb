@@ -35,4 +35,56 @@ Public Class VentanaTests
             Assert.Contains("UsarOutLook=False", ini)
         End Using
     End Sub
+
+    <Fact>
+    Public Sub SalirDelUsuarioRellenaToFromYSmtp()
+        Using programa As New Programa("SMTP=", "EnviarMailAdmin=False")
+            programa.Iniciar()
+            Escribir("^Nombre de usuario", 180, "yo@ejemplo.example")
+            Xdotool("key Tab")
+            Pulsar("^Enviar mail de prueba")
+            Assert.True(Esperar(Function() Ventanas("^SendMailX$").Length = 1))
+            Dim ini = File.ReadAllText(programa.Ini)
+            For Each linea In {"TestMailTo=yo@ejemplo.example", "TestMailFrom=yo@ejemplo.example", "SMTP=mail.ejemplo.example"}
+                Assert.Contains(linea, ini)
+            Next
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub LasOpcionesSeGuardanAlCambiarYSeRecuperanAlArrancar()
+        Dim opciones = {"^Detectar archivos", "^Detectar peticiones", "^Detectar SHELL", "^Enviar 1 mail", "^Usar Outlook"}
+        Dim llaves = {"DetectarFicheros=", "DetectarTabla=", "DetectarShell=", "EnviarMailAdmin=", "UsarOutlook="}
+        Using programa As New Programa("TestMailFrom=de@localhost", "Provider=" & Provider)
+            For Each valores In {New String() {"False", "True", "False", "False", "True"}, New String() {"True", "False", "True", "True", "False"}}
+                Dim proceso = programa.Iniciar()
+                For i = 0 To 4
+                    Pulsar(opciones(i))
+                    Assert.True(Esperar(Function() File.ReadAllText(programa.Ini).Contains(llaves(i) & valores(i))))
+                Next
+                proceso.Kill()
+                proceso.WaitForExit()
+            Next
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub CerrarLaVentanaLaLlevaALaBandejaUnClicEnElIconoLaDevuelveYFinalizarTermina()
+        Using programa As New Programa("EnviarMailAdmin=False")
+            programa.Ejecutar("openbox", "")
+            Threading.Thread.Sleep(1000)
+            programa.Ejecutar("trayer", "--edge bottom --align right --widthtype pixel --width 100 --height 24")
+            Threading.Thread.Sleep(1000)
+            Dim proceso = programa.Iniciar()
+            ' Until the window manager and the tray have taken the window and its icon.
+            Assert.True(Esperar(Function() Xdotool("search --onlyvisible --name ""^Envio MAILS"" windowactivate --sync key alt+F4 sleep 1 search --onlyvisible --name ""^Envio MAILS""") = ""))
+            Assert.False(proceso.HasExited)
+            Assert.True(Esperar(Function()
+                                    Pulsar("^panel$", 87)
+                                    Return Xdotool("search --onlyvisible --name ""^Envio MAILS""") <> ""
+                                End Function))
+            Pulsar("^Finalizar$")
+            Assert.True(proceso.WaitForExit(10000))
+        End Using
+    End Sub
 End Class

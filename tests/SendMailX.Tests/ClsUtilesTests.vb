@@ -1,0 +1,46 @@
+Imports System.Windows.Forms
+
+Public Class ClsUtilesTests
+
+    <Fact>
+    Public Sub ToBooleanLeeLaPrimeraLetraYDaElDefectoSiVacio()
+        For Each valor In {"true", "S", "si", "1"}
+            Assert.True(clsUtiles.ToBoolean(valor))
+        Next
+        For Each valor In {"False", "No", "0"}
+            Assert.False(clsUtiles.ToBoolean(valor, True))
+        Next
+        Assert.True(clsUtiles.ToBoolean("", True))
+        Assert.False(clsUtiles.ToBoolean(""))
+    End Sub
+
+    <Fact>
+    Public Sub GetWhereTomaElWhereHastaElOrderBy()
+        Assert.Equal("WHERE a=1", clsUtiles.GetWhere("SELECT * FROM t WHERE a=1 ORDER BY b"))
+        Assert.Equal("WHERE a=1", clsUtiles.GetWhere("SELECT * FROM t WHERE a=1"))
+        Assert.Equal("", clsUtiles.GetWhere("SELECT * FROM t ORDER BY b"))
+    End Sub
+
+    <Fact>
+    Public Sub NTS_CrearDirectorioCreaLaCarpetaQueFalta()
+        Dim carpeta = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"), "sub")
+        clsUtiles.NTS_CrearDirectorio(carpeta)
+        Assert.True(Directory.Exists(carpeta))
+    End Sub
+
+    <Fact>
+    Public Sub UnClicEnLaCabeceraOrdenaLaListaYOtroLaInvierte()
+        clsIni.Archivo = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".ini")
+        Using ventana As New frmSenderMail
+            Dim lista = CType(GetType(frmSenderMail).GetProperty("ListView1", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(ventana), ListView)
+            For Each destino In {"b", "c", "a"}
+                lista.Items.Add(New ListViewItem({"", "", destino}))
+            Next
+            Dim clic = Sub() GetType(ListView).GetMethod("OnColumnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(lista, {New ColumnClickEventArgs(2)})
+            clic()
+            Assert.Equal({"a", "b", "c"}, lista.Items.Cast(Of ListViewItem).Select(Function(f) f.SubItems(2).Text))
+            clic()
+            Assert.Equal({"c", "b", "a"}, lista.Items.Cast(Of ListViewItem).Select(Function(f) f.SubItems(2).Text))
+        End Using
+    End Sub
+End Class

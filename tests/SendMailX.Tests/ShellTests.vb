@@ -1,0 +1,22 @@
+<Collection("Programa")>
+Public Class ShellTests
+
+    <Fact>
+    Public Sub UnCommandEjecutaSuProgramaSinSolaparseYUnoQueNoExisteDaError()
+        Using programa As New Programa("EnviarMailAdmin=False")
+            Dim entrada = Path.Combine(programa.Carpeta, "ShellEntrada"), orden = Path.Combine(programa.Carpeta, "orden.txt")
+            Directory.CreateDirectory(entrada)
+            File.WriteAllText(Path.Combine(entrada, "a.command"), "/bin/sh" & vbCrLf & "-c ""sleep 2; echo a >> orden.txt""")
+            programa.Iniciar()
+            Assert.True(Esperar(Function() CorreosTests.Ficheros(programa, "ShellProcesados").Length = 1))
+            Assert.Matches("^\d+_a\.command\.commit$", CorreosTests.Ficheros(programa, "ShellProcesados")(0))
+            File.WriteAllText(Path.Combine(entrada, "b.command"), "no-existe" & vbCrLf)
+            File.WriteAllText(Path.Combine(entrada, "c.command"), "/bin/sh" & vbCrLf & "-c ""echo c >> orden.txt""")
+            Assert.True(Esperar(Function() File.Exists(orden) AndAlso File.ReadAllLines(orden).Length = 2))
+            Assert.Equal({"a", "c"}, File.ReadAllLines(orden))
+            Dim log = CorreosTests.Log(programa)
+            Assert.Contains("SHELL COMMAND", log)
+            Assert.True(Esperar(Function() CorreosTests.Log(programa).Contains("no-existe" & vbTab & vbTab & vbTab & "1")))
+        End Using
+    End Sub
+End Class
