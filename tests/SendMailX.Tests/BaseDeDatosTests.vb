@@ -1,7 +1,7 @@
 <Collection("Programa")>
 Public Class BaseDeDatosTests
 
-    Private Const Servicio As String = "TestMailFrom=de@localhost|EnviarMailAdmin=False|DetectarFicheros=False|DetectarShell=False|DetectarTabla=True|Provider=" & Provider
+    Private Shared ReadOnly Servicio As String() = {"TestMailFrom=de@localhost", "EnviarMailAdmin=False", "DetectarFicheros=False", "DetectarShell=False", "DetectarTabla=True", "Provider=" & Provider}
 
     Public Sub New()
         For Each tabla In {"Albaran_EnvioMail", "Albaran_Venta", "Albaran_Venta_Lineas", "Pedido_Venta_Lineas", "MailPromocion"}
@@ -28,7 +28,7 @@ Public Class BaseDeDatosTests
         Sql("INSERT INTO Pedido_Venta_Lineas (Pedido_Venta, Articulo, Descripcion, Cantidad, CantidadServida) VALUES (@p0, @p1, @p2, @p3, @p4)", 77, "B2", "Tuerca", 10, 4)
         Sql("INSERT INTO MailPromocion (IDLinea, MailPromocion, F_Desde, F_Fin) VALUES (@p0, @p1, @p2, @p3)", 1, "Promo de hoy", Now.Date, Now.Date)
         Sql("INSERT INTO MailPromocion (IDLinea, MailPromocion, F_Desde, F_Fin) VALUES (@p0, @p1, @p2, @p3)", 2, "Promo pasada", Now.Date.AddDays(-9), Now.Date.AddDays(-1))
-        Using programa As New Programa(Servicio.Split("|"c).Concat({"MailEnvioMercanciaOK=almacen@localhost"}).ToArray())
+        Using programa As New Programa(Servicio.Concat({"MailEnvioMercanciaOK=almacen@localhost"}).ToArray())
             programa.Iniciar()
             Assert.True(Esperar(Function() Ventanas("procesos: 3$").Length = 1))
             Dim correo = Assert.Single(Correos())
@@ -48,7 +48,7 @@ Public Class BaseDeDatosTests
         Pedir(1, 601, "")
         Pedir(2, 602, "mal direccion")
         Sql("INSERT INTO Albaran_Venta_Lineas (Albaran_Venta, Articulo, Descripcion, Cantidad) VALUES (@p0, @p1, @p2, @p3)", 601, "A1", "Tornillo", 5)
-        Using programa As New Programa(Servicio.Split("|"c).Concat({"MailEnvioMercanciaError=errores@localhost", "MailError=avisos@localhost"}).ToArray())
+        Using programa As New Programa(Servicio.Concat({"MailEnvioMercanciaError=errores@localhost", "MailError=avisos@localhost"}).ToArray())
             programa.Iniciar()
             Assert.True(Esperar(Function() Correos().Length = 2))
             Dim sinMailto = Correos().Single(Function(c) c.Contains("X-RcptTo: errores@localhost"))

@@ -6,7 +6,7 @@ Public Class OfficeTests
         Using programa As New Programa("UsarOutLook=True", "EnviarMailAdmin=False")
             programa.Dejar("tres", "From:de@localhost", "To:para@localhost", "Asunto:Hola", "CC:", "CCO:", "", "", "", "Mensaje:linea 1", "linea 2")
             programa.Iniciar()
-            Assert.True(Esperar(Function() CorreosTests.Ficheros(programa, "Enviado").Length = 2))
+            Assert.True(Esperar(Function() programa.Ficheros("Enviado").Length = 2))
             Dim mensaje = File.ReadAllText(Directory.GetFiles(Path.Combine(programa.Carpeta, "Outlook")).Single())
             Assert.Equal("To: para@localhost" & vbLf & "Subject: Hola" & vbLf & "Attachments: tres.txt" & vbLf & "Sent: False" & vbLf & vbLf & "linea 1<BR>linea 2", mensaje)
             Assert.Empty(Correos())

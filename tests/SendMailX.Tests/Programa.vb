@@ -105,6 +105,16 @@ Public Class Programa
         End Get
     End Property
 
+    ' The names of the files in one of the program's folders.
+    Public Function Ficheros(subcarpeta As String) As String()
+        Dim ruta = Path.Combine(Carpeta, subcarpeta)
+        Return If(Directory.Exists(ruta), Directory.GetFiles(ruta).Select(Function(f) Path.GetFileName(f)).ToArray(), {})
+    End Function
+
+    Public Function Log() As String
+        Return File.ReadAllText(Path.Combine(Carpeta, "Logs", Format(Now, "yyyyMMdd") & ".log"))
+    End Function
+
     ' Drops X.mailto (key:value lines after the attachment and final folder lines, ending in CR LF
     ' as on Windows) with its attachment X.txt in Envios\.
     Public Sub Dejar(nombre As String, ParamArray lineas() As String)

@@ -8,15 +8,14 @@ Public Class ShellTests
             Directory.CreateDirectory(entrada)
             File.WriteAllText(Path.Combine(entrada, "a.command"), "/bin/sh" & vbCrLf & "-c ""sleep 2; echo a >> orden.txt""")
             programa.Iniciar()
-            Assert.True(Esperar(Function() CorreosTests.Ficheros(programa, "ShellProcesados").Length = 1))
-            Assert.Matches("^\d+_a\.command\.commit$", CorreosTests.Ficheros(programa, "ShellProcesados")(0))
+            Assert.True(Esperar(Function() programa.Ficheros("ShellProcesados").Length = 1))
+            Assert.Matches("^\d+_a\.command\.commit$", programa.Ficheros("ShellProcesados")(0))
             File.WriteAllText(Path.Combine(entrada, "b.command"), "no-existe" & vbCrLf)
             File.WriteAllText(Path.Combine(entrada, "c.command"), "/bin/sh" & vbCrLf & "-c ""echo c >> orden.txt""")
             Assert.True(Esperar(Function() File.Exists(orden) AndAlso File.ReadAllLines(orden).Length = 2))
             Assert.Equal({"a", "c"}, File.ReadAllLines(orden))
-            Dim log = CorreosTests.Log(programa)
-            Assert.Contains("SHELL COMMAND", log)
-            Assert.True(Esperar(Function() CorreosTests.Log(programa).Contains("no-existe" & vbTab & vbTab & vbTab & "1")))
+            Assert.Contains("SHELL COMMAND", programa.Log())
+            Assert.True(Esperar(Function() programa.Log().Contains("no-existe" & vbTab & vbTab & vbTab & "1")))
         End Using
     End Sub
 End Class
