@@ -39,7 +39,7 @@ Public Class BaseDeDatosTests
             Assert.Contains("<TD>Tuerca</TD>", html)
             Assert.Contains("Promo de hoy", html)
             Assert.DoesNotContain("Promo pasada", html)
-            Assert.NotNull(Sql("SELECT MailEnviado FROM Albaran_EnvioMail WHERE IDRegistro = @p0", 1))
+            Assert.True(IsDate(Sql("SELECT MailEnviado FROM Albaran_EnvioMail WHERE IDRegistro = @p0", 1)))
         End Using
     End Sub
 
@@ -54,7 +54,7 @@ Public Class BaseDeDatosTests
             Dim sinMailto = Correos().Single(Function(c) c.Contains("X-RcptTo: errores@localhost"))
             Assert.Contains("Subject: Falta MAIL para notificar esta salida", sinMailto)
             Assert.EndsWith("<TD>Tornillo</TD>" & vbLf & "<TD>5</TD>" & vbLf & "</TR>" & vbLf & "</TABLE>" & vbLf & "</body></html>", Cuerpo(sinMailto))
-            Assert.NotNull(Sql("SELECT MailEnviado FROM Albaran_EnvioMail WHERE IDRegistro = 1"))
+            Assert.True(IsDate(Sql("SELECT MailEnviado FROM Albaran_EnvioMail WHERE IDRegistro = 1")))
             Dim aviso = Correos().Single(Function(c) c.Contains("X-RcptTo: avisos@localhost"))
             Assert.Contains("Subject: Error en servidor envio mails a:mal direccion", aviso)
             Assert.Equal(0, Sql("SELECT EnviarMail FROM Albaran_EnvioMail WHERE IDRegistro = 2 AND MailError IS NOT NULL AND MailEnviado IS NULL"))

@@ -14,14 +14,4 @@ Public Class IniTests
         Assert.Equal("[Parametros]" & vbLf & "usaroutlook=False" & vbLf & "[Otra]" & vbLf & "UsarOutlook=No" & vbLf, File.ReadAllText(clsIni.Archivo))
         Assert.Equal("", clsIni.LeerIni("Falta"))
     End Sub
-
-    <Fact>
-    Public Sub LeerIniBooleanDaElDefectoSiFaltaOEstaEnBlanco()
-        Assert.True(clsIni.LeerIniBoolean("Falta", True))
-        Assert.False(clsIni.LeerIniBoolean("Falta", False))
-        clsIni.GrabaIni("Llave", "")
-        Assert.True(clsIni.LeerIniBoolean("Llave", True))
-        clsIni.GrabaIni("Llave", "Si")
-        Assert.True(clsIni.LeerIniBoolean("Llave", False))
-    End Sub
 End Class

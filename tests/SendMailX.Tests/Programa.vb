@@ -12,8 +12,19 @@ Public Class Servidores
         Next
         Smtp = Process.Start("/usr/bin/python3", "-m aiosmtpd -n -l 127.0.0.2:25 -c aiosmtpd.handlers.Mailbox " & Maildir)
         SqlServer = Process.Start("mono", String.Format("{0}/SqlServer.exe 14330 {1}/SendMailX.db {2}/../../../SendMailX.sql", Path.GetDirectoryName(GetType(Programa).Assembly.Location), Raiz, Compilado))
-        Threading.Thread.Sleep(1500)
+        Esperar(Function() Escucha("127.0.0.2", 25) AndAlso Escucha("127.0.0.1", 14330))
     End Sub
+
+    ' Whether a server answers on the address and port.
+    Private Shared Function Escucha(direccion As String, puerto As Integer) As Boolean
+        Try
+            Using cliente As New Net.Sockets.TcpClient(direccion, puerto)
+                Return True
+            End Using
+        Catch ex As Net.Sockets.SocketException
+            Return False
+        End Try
+    End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Smtp.Kill()
