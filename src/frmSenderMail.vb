@@ -45,6 +45,7 @@ Public Class frmSenderMail
                 Dim Informe As String
                 Informe = modDatos.GenerarHtml(Environment.GetCommandLineArgs(2))
                 EnviarMaiSM.clsSendMail.SendMail(txtFrom.Text, txtTo.Text, "INFORME", Informe, txtUsuario.Text, txtClave.Text, txtSMTP.Text, "", "", "", CheckUsarOutlook.Checked)
+                IconosOff()
                 End
             End If
         End If
