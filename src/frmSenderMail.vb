@@ -552,7 +552,7 @@ Public Class frmSenderMail
                 Mailto = DT.Rows(I).Item("Mailto") & ""
                 DocGenerador = DimeDocGenerador(DocPedido)
                 DocFuente = DocPedido
-                FechaDoc = DT.Rows(I).Item("F_Solicitud") & ""
+                FechaDoc = If(IsDBNull(DT.Rows(I).Item("F_Solicitud")), Now.Date, DT.Rows(I).Item("F_Solicitud"))
                 CamposHtml = modDatos.GenerarHtml("GetLineasEnvioMailPedido " & DocFuente)
                 Asunto = Replace(Texto, "%fecha%", Now.Date, 1, -1, vbTextCompare)
                 Asunto = Replace(Asunto, "%fechadoc%", FechaDoc.Date, 1, -1, vbTextCompare)

@@ -29,7 +29,7 @@ Module modDatos
         'load the column headers
         strTable = strTable & "<TR>" & ControlChars.CrLf
         For Each myColumn In tdata.Columns
-            strTable = strTable & "<TH>" & myColumn.ColumnName & "</TH>" & ControlChars.CrLf
+            strTable = strTable & "<TH>" & Net.WebUtility.HtmlEncode(myColumn.ColumnName) & "</TH>" & ControlChars.CrLf
         Next
         strTable = strTable & "</TR>" & ControlChars.CrLf
         'iterate through every row in the table
@@ -37,7 +37,7 @@ Module modDatos
             strTable = strTable & "<TR>" & ControlChars.CrLf
             '...and every column in each row
             For colCounter = 0 To tdata.Columns.Count - 1
-                strTable = strTable & "<TD>" & tdata.Rows(counter).Item(colCounter) & "</TD>" & ControlChars.CrLf
+                strTable = strTable & "<TD>" & Net.WebUtility.HtmlEncode(tdata.Rows(counter).Item(colCounter) & "") & "</TD>" & ControlChars.CrLf
             Next
             strTable = strTable & "</TR>" & ControlChars.CrLf
         Next
@@ -46,13 +46,14 @@ Module modDatos
     End Function
 
     ''' <summary>
-    ''' Opens the connection on first use and returns the same instance after that. If opening
+    ''' Opens the connection on first use and returns the same instance while it stays open; a
+    ''' connection that the server has closed is replaced by a new one. If opening
     ''' fails, the field is reset so the next call tries again. The original error text, stack trace
     ''' included, becomes the new exception's message.
     ''' </summary>
     Public Function GetConexion() As SqlClient.SqlConnection
         Try
-            If Not _Conexion Is Nothing Then
+            If Not _Conexion Is Nothing AndAlso _Conexion.State = ConnectionState.Open Then
                 Return _Conexion
             End If
             _Conexion = New SqlClient.SqlConnection(GetConnectionString())
@@ -77,12 +78,13 @@ Module modDatos
             Dim da As New SqlDataAdapter()
             da.SelectCommand = cmd
             Dim dt As New DataTable
-            Dim r As SqlDataReader = cmd.ExecuteReader()
-            Dim dra As clsUtilesCapaDatos.DataReaderAdapter
-            dra = New clsUtilesCapaDatos.DataReaderAdapter
-            dra.FillFromReader(dt, r)
-            dt.Load(r)
-            Return dt
+            Using r As SqlDataReader = cmd.ExecuteReader()
+                Dim dra As clsUtilesCapaDatos.DataReaderAdapter
+                dra = New clsUtilesCapaDatos.DataReaderAdapter
+                dra.FillFromReader(dt, r)
+                dt.Load(r)
+                Return dt
+            End Using
         Catch ex As Exception
             Throw New Exception(ex.Message, ex.InnerException)
         End Try

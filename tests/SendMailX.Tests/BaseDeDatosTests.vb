@@ -46,6 +46,7 @@ Public Class BaseDeDatosTests
     <Fact>
     Public Sub SinMailtoSinPedidoSinPromocionYConEnvioFallido()
         Pedir(1, 601, "")
+        Sql("UPDATE Albaran_EnvioMail SET F_Solicitud = NULL WHERE IDRegistro = 1")
         Pedir(2, 602, "mal direccion")
         Sql("INSERT INTO Albaran_Venta_Lineas (Albaran_Venta, Articulo, Descripcion, Cantidad) VALUES (@p0, @p1, @p2, @p3)", 601, "A1", "Tornillo", 5)
         Using programa As New Programa(Servicio.Concat({"MailEnvioMercanciaError=errores@localhost", "MailError=avisos@localhost"}).ToArray())
@@ -62,8 +63,25 @@ Public Class BaseDeDatosTests
     End Sub
 
     <Fact>
+    Public Sub TrasReiniciarseElServidorSqlLasPeticionesSiguenSaliendo()
+        Dim servidor As String = Path.GetDirectoryName(GetType(Programa).Assembly.Location) & "/SqlServer.exe 14331 " & Raiz & "/SendMailX.db"
+        Using programa As New Programa(Servicio.Take(5).Concat({"Provider=" & Provider.Replace("14330", "14331")}).ToArray())
+            Dim sqlServer As Process = programa.Ejecutar("mono", servidor)
+            Assert.True(Esperar(Function() Servidores.Escucha("127.0.0.1", 14331)))
+            programa.Iniciar()
+            sqlServer.Kill()
+            sqlServer.WaitForExit()
+            programa.Ejecutar("mono", servidor)
+            Assert.True(Esperar(Function() Servidores.Escucha("127.0.0.1", 14331)))
+            Pedir(1, 801, "cliente@localhost")
+            Assert.True(Esperar(Function() Correos().Length = 1))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ElInformeSqlDeLaLineaDeComandosLlegaComoTablaHtml()
         Sql("INSERT INTO Albaran_Venta_Lineas (Albaran_Venta, Articulo, Descripcion, Cantidad) VALUES (@p0, @p1, @p2, @p3)", 701, "C3", "Arandela", 8)
+        Sql("INSERT INTO Albaran_Venta_Lineas (Albaran_Venta, Articulo, Descripcion, Cantidad) VALUES (@p0, @p1, @p2, @p3)", 702, "M6 & M8", "Tuerca", 2)
         Using programa As New Programa("TestMailFrom=de@localhost", "TestMailTo=jefe@localhost", "Provider=" & Provider)
             Dim proceso As Process = programa.Iniciar("SQL ""SELECT Articulo, Cantidad FROM Albaran_Venta_Lineas""")
             Assert.True(proceso.WaitForExit(20000))
@@ -72,6 +90,7 @@ Public Class BaseDeDatosTests
             Assert.Contains("Subject: INFORME", correo)
             Assert.Contains("X-RcptTo: jefe@localhost", correo)
             Assert.Contains("<TH>Articulo</TH>" & vbLf & "<TH>Cantidad</TH>" & vbLf & "</TR>" & vbLf & "<TR>" & vbLf & "<TD>C3</TD>" & vbLf & "<TD>8</TD>", Cuerpo(correo))
+            Assert.Contains("<TD>M6 &amp; M8</TD>", Cuerpo(correo))
         End Using
     End Sub
 End Class

@@ -16,7 +16,7 @@ Public Class Servidores
     End Sub
 
     ' Whether a server answers on the address and port.
-    Private Shared Function Escucha(direccion As String, puerto As Integer) As Boolean
+    Public Shared Function Escucha(direccion As String, puerto As Integer) As Boolean
         Try
             Using cliente As New Net.Sockets.TcpClient(direccion, puerto)
                 Return True
