@@ -179,6 +179,7 @@ Public Class frmSenderMail
 
     Private Sub MiShell(ByVal Comando As String, ByVal Argumentos As String)
         CheckEjecutando.Checked = True
+        If Not p Is Nothing Then p.Dispose()
         p = New Process()
         AddHandler p.Exited, AddressOf p_Exited
         p.EnableRaisingEvents = True
@@ -286,13 +287,16 @@ Public Class frmSenderMail
                     ErrInLw = ErrInLw + 1
                 End If
             End If
-            NotifyIcon1.Text = "Mensaje enviado"
+            Dim Aviso As String = "Mensaje enviado"
+            If State = "1" Then Aviso = "Error"
+            NotifyIcon1.Text = Aviso
             NotifyIcon1.Visible = True
-            NotifyIcon1.ShowBalloonTip(8000, "Mensaje enviado", C1, ToolTipIcon.Info)
+            NotifyIcon1.ShowBalloonTip(8000, Aviso, C1, ToolTipIcon.Info)
 
             If Dir(FilePath, FileAttribute.Directory) = "" Then
                 MkDir(FilePath)
             End If
+            FileLog = RutaBase & "\Logs\" & Format(DateTime.Now, "yyyyMMdd") & ".log"
             My.Computer.FileSystem.WriteAllText(FileLog, Now & ":" & WriteStr & vbNewLine, True)
 
         Catch ex As Exception
@@ -734,6 +738,7 @@ Public Class frmSenderMail
             Comenzar()
         Catch ex As Exception
             Detener()
+            MiMsg(ex.Message)
         End Try
 
     End Sub

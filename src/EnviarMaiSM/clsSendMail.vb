@@ -100,6 +100,9 @@ Public Class clsSendMail
             ' The caller receives a new exception carrying the same message and the original's
             ' inner exception.
             Throw New Exception(ex.Message, ex.InnerException)
+        Finally
+            MailMsg.Dispose()
+            SmtpMail.Dispose()
         End Try
 
     End Function
