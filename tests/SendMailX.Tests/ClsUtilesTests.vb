@@ -26,6 +26,7 @@ Public Class ClsUtilesTests
     <Fact>
     Public Sub UnClicEnLaCabeceraOrdenaLaListaYOtroLaInvierte()
         clsIni.Archivo = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".ini")
+        File.WriteAllLines(clsIni.Archivo, {"[Parametros]", "DetectarTabla=False"})
         Using ventana As New frmSenderMail
             Dim lista = CType(GetType(frmSenderMail).GetProperty("ListView1", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(ventana), ListView)
             For Each destino In {"b", "c", "a"}
