@@ -296,7 +296,7 @@ Public Class frmSenderMail
             If Dir(FilePath, FileAttribute.Directory) = "" Then
                 MkDir(FilePath)
             End If
-            FileLog = RutaBase & "\Logs\" & Format(DateTime.Now, "yyyyMMdd") & ".log"
+            FileLog = FilePath & "\" & Format(DateTime.Now, "yyyyMMdd") & ".log"
             My.Computer.FileSystem.WriteAllText(FileLog, Now & ":" & WriteStr & vbNewLine, True)
 
         Catch ex As Exception
