@@ -32,7 +32,7 @@ Public Class frmSenderMail
         End Try
     End Sub
 
-    Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdComenzar.Click
+    Private Sub cmdComenzar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdComenzar.Click
         Timer1.Interval = 1
         Comenzar()
     End Sub
@@ -203,7 +203,7 @@ Public Class frmSenderMail
             Fichero = Dir(Enviando & "*.mailto", vbArchive)
             If Fichero <> "" Then
 
-                Dim strFichero, ToFichero, FromFichero, CopyId As String
+                Dim strFichero, ToFichero, FromFichero, CarpetaDestino As String
                 Dim From, To1, CC, CCO, Asunto, CarpetaFinal, Attach1 As String
 
                 Dim MyStreamReader As StreamReader
@@ -224,13 +224,13 @@ Public Class frmSenderMail
                 MyStreamReader.Close()
 
                 If CarpetaFinal = "" Then
-                    CopyId = Enviado
+                    CarpetaDestino = Enviado
                 Else
-                    CopyId = CarpetaFinal
+                    CarpetaDestino = CarpetaFinal
                 End If
 
-                If Not FileIO.FileSystem.DirectoryExists(CopyId) Then
-                    FileIO.FileSystem.CreateDirectory(CopyId)
+                If Not FileIO.FileSystem.DirectoryExists(CarpetaDestino) Then
+                    FileIO.FileSystem.CreateDirectory(CarpetaDestino)
                 End If
 
                 Dim Exito As Boolean
@@ -242,10 +242,10 @@ Public Class frmSenderMail
                     Dim LaGuid As String
                     LaGuid = System.Guid.NewGuid.ToString()
 
-                    FileIO.FileSystem.MoveFile(Enviando & Fichero, CopyId & LaGuid & "." & Fichero)
-                    FileIO.FileSystem.MoveFile(Enviando & strFichero, CopyId & LaGuid & "." & strFichero)
+                    FileIO.FileSystem.MoveFile(Enviando & Fichero, CarpetaDestino & LaGuid & "." & Fichero)
+                    FileIO.FileSystem.MoveFile(Enviando & strFichero, CarpetaDestino & LaGuid & "." & strFichero)
 
-                    AddEnviado(CopyId, strFichero, "File", To1, "0")
+                    AddEnviado(CarpetaDestino, strFichero, "File", To1, "0")
                     ProcesarCarpetaEnviando = True
                 Else
                     MiMsg("Fallo en el envio de los archivos de la carpeta " & Enviando)
@@ -521,7 +521,7 @@ Public Class frmSenderMail
         Dim SQL As String
         Dim Trozos As Data.DataTable
 
-        Generador = 0I
+        Generador = 0
         SQL = "Select DocGenerador From Albaran_Venta Where Albaran_Venta=" & DocOrigen
         Trozos = modDatos.DTConsultar(SQL, Nothing)
         If Trozos.Rows.Count > 0 Then
@@ -635,7 +635,7 @@ Public Class frmSenderMail
             Try
                 HacerVisible()
                 AddEnviado(ex.Message, "Doc:" & Documento, "Error al enviar mail Sql Server", strTo, "1")
-                EnviarError(ex.Message.ToString, strTo)
+                EnviarError(ex.Message, strTo)
             Catch ex2 As Exception
                 AddEnviado(ex2.Message, "Doc:" & Documento, "Error al notificar error mail Sql Server", strTo, "1")
             End Try
@@ -654,7 +654,7 @@ Public Class frmSenderMail
                 EnviarError = True
             End If
         Catch ex2 As Exception
-            AddEnviado(ex2.Message, If(ex2.InnerException IsNot Nothing, ex2.InnerException.Message.ToString, ""), "Error al notificar error mail Sql Server", txtMailError.Text, "1")
+            AddEnviado(ex2.Message, If(ex2.InnerException IsNot Nothing, ex2.InnerException.Message, ""), "Error al notificar error mail Sql Server", txtMailError.Text, "1")
             EnviarError = False
         End Try
         DetenidoPorError = False

@@ -75,8 +75,6 @@ Module modDatos
     Public Function DTConsultar(ByVal consulta As String, Optional ByVal dictParam As Dictionary(Of String, Object) = Nothing) As DataTable
         Try
             Dim cmd As SqlCommand = ObtenerCommandParametros(consulta, dictParam)
-            Dim da As New SqlDataAdapter()
-            da.SelectCommand = cmd
             Dim dt As New DataTable
             Using r As SqlDataReader = cmd.ExecuteReader()
                 Dim dra As clsUtilesCapaDatos.DataReaderAdapter
@@ -95,7 +93,6 @@ Module modDatos
             Dim cmd As SqlCommand = New SqlClient.SqlCommand(consulta, GetConexion())
             If Not dictParam Is Nothing Then
                 For Each k As String In dictParam.Keys
-                    Dim value As Object = dictParam(k)
                     cmd.Parameters.AddWithValue(k, dictParam(k))
                 Next
             End If

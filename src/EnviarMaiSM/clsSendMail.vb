@@ -62,9 +62,6 @@ Public Class clsSendMail
             Dim buffer As MemoryStream = _
                  New MemoryStream(fileData)
 
-            Dim sw As StreamWriter = New StreamWriter(buffer)
-
-            sw.Flush()
             buffer.Position = 0
 
             Dim pos As Long
