@@ -13,9 +13,9 @@ Namespace Excel
         End Property
 
         Public WriteOnly Property Visible As Boolean
-            Set(value As Boolean)
+            Set(ByVal value As Boolean)
                 If value Then
-                    For Each hoja In Workbooks.Libros.SelectMany(Function(l) l.Worksheets.Hojas)
+                    For Each hoja As Worksheet In Workbooks.Libros.SelectMany(Function(l) l.Worksheets.Hojas)
                         hoja.Escribir()
                     Next
                 End If
@@ -51,10 +51,10 @@ Namespace Excel
         Public ReadOnly Columns As New Lines
 
         Friend Sub Escribir()
-            Dim archivo = Path.Combine(Path.GetDirectoryName(GetType(Worksheet).Assembly.Location), "Excel", Guid.NewGuid().ToString("N") & ".txt")
+            Dim archivo As String = Path.Combine(Path.GetDirectoryName(GetType(Worksheet).Assembly.Location), "Excel", Guid.NewGuid().ToString("N") & ".txt")
             Directory.CreateDirectory(Path.GetDirectoryName(archivo))
             Using salida As New StreamWriter(archivo)
-                For fila = 1 To Cells.Filas
+                For fila As Integer = 1 To Cells.Filas
                     salida.WriteLine(String.Join(vbTab, Enumerable.Range(1, Cells.Columnas).Select(Function(columna) Cells.Item(fila, columna))))
                 Next
             End Using
@@ -65,13 +65,13 @@ Namespace Excel
         Private ReadOnly Valores As New Dictionary(Of String, Object)
         Friend Filas, Columnas As Integer
 
-        Public Property Item(fila As Integer, columna As Integer) As Object
+        Public Property Item(ByVal fila As Integer, ByVal columna As Integer) As Object
             Get
                 Dim valor As Object = Nothing
                 Valores.TryGetValue(fila & "," & columna, valor)
                 Return valor
             End Get
-            Set(value As Object)
+            Set(ByVal value As Object)
                 Valores(fila & "," & columna) = value
                 Filas = Math.Max(Filas, fila)
                 Columnas = Math.Max(Columnas, columna)
@@ -84,7 +84,7 @@ Namespace Excel
         Public HorizontalAlignment As Object
         Public ReadOnly Font As New Font
 
-        Public Function Item(indice As Integer) As Lines
+        Public Function Item(ByVal indice As Integer) As Lines
             Return Me
         End Function
 

@@ -5,11 +5,11 @@ Namespace Outlook
 
     Public Class Application
 
-        Public Function GetNamespace(tipo As String) As Object
+        Public Function GetNamespace(ByVal tipo As String) As Object
             Return Me
         End Function
 
-        Public Function CreateItem(tipo As Integer) As MailItem
+        Public Function CreateItem(ByVal tipo As Integer) As MailItem
             Return New MailItem
         End Function
     End Class
@@ -26,7 +26,7 @@ Namespace Outlook
             Get
                 Return Para
             End Get
-            Set(value As String)
+            Set(ByVal value As String)
                 Para = value
                 Escribir()
             End Set
@@ -36,7 +36,7 @@ Namespace Outlook
             Get
                 Return Asunto
             End Get
-            Set(value As String)
+            Set(ByVal value As String)
                 Asunto = value
                 Escribir()
             End Set
@@ -46,7 +46,7 @@ Namespace Outlook
             Get
                 Return Cuerpo
             End Get
-            Set(value As String)
+            Set(ByVal value As String)
                 Cuerpo = value
                 Escribir()
             End Set
@@ -73,11 +73,11 @@ Namespace Outlook
         Private ReadOnly Mensaje As MailItem
         Friend ReadOnly Nombres As New List(Of String)
 
-        Friend Sub New(mensaje As MailItem)
+        Friend Sub New(ByVal mensaje As MailItem)
             Me.Mensaje = mensaje
         End Sub
 
-        Public Sub Add(ruta As String)
+        Public Sub Add(ByVal ruta As String)
             Nombres.Add(ruta.Substring(ruta.LastIndexOfAny({"/"c, "\"c}) + 1))
             Mensaje.Escribir()
         End Sub

@@ -4,18 +4,18 @@ Public Class BaseDeDatosTests
     Private Shared ReadOnly Servicio As String() = {"TestMailFrom=de@localhost", "EnviarMailAdmin=False", "DetectarFicheros=False", "DetectarShell=False", "DetectarTabla=True", "Provider=" & Provider}
 
     Public Sub New()
-        For Each tabla In {"Albaran_EnvioMail", "Albaran_Venta", "Albaran_Venta_Lineas", "Pedido_Venta_Lineas", "MailPromocion"}
+        For Each tabla As String In {"Albaran_EnvioMail", "Albaran_Venta", "Albaran_Venta_Lineas", "Pedido_Venta_Lineas", "MailPromocion"}
             Sql("DELETE FROM " & tabla)
         Next
     End Sub
 
-    Private Shared Sub Pedir(registro As Integer, documento As Integer, mailto As String)
+    Private Shared Sub Pedir(ByVal registro As Integer, ByVal documento As Integer, ByVal mailto As String)
         Sql("INSERT INTO Albaran_EnvioMail (IDRegistro, Documento, Mailto, F_Solicitud, EnviarMail, EnVentas) VALUES (@p0, @p1, @p2, @p3, 1, 1)", registro, documento, mailto, New Date(2026, 3, 9, 10, 30, 0))
     End Sub
 
     ' The mail's HTML body, decoded from its transfer encoding, with its lines ending in vbLf.
-    Private Shared Function Cuerpo(correo As String) As String
-        Dim partes = correo.Split({vbLf & vbLf}, 2, StringSplitOptions.None)
+    Private Shared Function Cuerpo(ByVal correo As String) As String
+        Dim partes As String() = correo.Split({vbLf & vbLf}, 2, StringSplitOptions.None)
         If correo.Contains("Content-Transfer-Encoding: base64") Then partes(1) = Text.Encoding.UTF8.GetString(Convert.FromBase64String(partes(1)))
         Return partes(1).Replace(vbCr, "")
     End Function
@@ -31,9 +31,9 @@ Public Class BaseDeDatosTests
         Using programa As New Programa(Servicio.Concat({"MailEnvioMercanciaOK=almacen@localhost"}).ToArray())
             programa.Iniciar()
             Assert.True(Esperar(Function() Ventanas("procesos: 3$").Length = 1))
-            Dim correo = Assert.Single(Correos())
+            Dim correo As String = Assert.Single(Correos())
             Assert.Contains("X-RcptTo: cliente@localhost, almacen@localhost", correo)
-            Dim html = Cuerpo(correo)
+            Dim html As String = Cuerpo(correo)
             Assert.Contains("El día " & CStr(New Date(2026, 3, 9)) & " hemos realizado el envío de su pedido correspondiente al ALBARAN 501", html)
             Assert.Contains("<TD>Tornillo</TD>", html)
             Assert.Contains("<TD>Tuerca</TD>", html)
@@ -52,11 +52,11 @@ Public Class BaseDeDatosTests
         Using programa As New Programa(Servicio.Concat({"MailEnvioMercanciaError=errores@localhost", "MailError=avisos@localhost"}).ToArray())
             programa.Iniciar()
             Assert.True(Esperar(Function() Correos().Length = 2))
-            Dim sinMailto = Correos().Single(Function(c) c.Contains("X-RcptTo: errores@localhost"))
+            Dim sinMailto As String = Correos().Single(Function(c) c.Contains("X-RcptTo: errores@localhost"))
             Assert.Contains("Subject: Falta MAIL para notificar esta salida", sinMailto)
             Assert.EndsWith("<TD>Tornillo</TD>" & vbLf & "<TD>5</TD>" & vbLf & "</TR>" & vbLf & "</TABLE>" & vbLf & "</body></html>", Cuerpo(sinMailto))
             Assert.True(IsDate(Sql("SELECT MailEnviado FROM Albaran_EnvioMail WHERE IDRegistro = 1")))
-            Dim aviso = Correos().Single(Function(c) c.Contains("X-RcptTo: avisos@localhost"))
+            Dim aviso As String = Correos().Single(Function(c) c.Contains("X-RcptTo: avisos@localhost"))
             Assert.Contains("Subject: Error en servidor envio mails a:mal direccion", aviso)
             Assert.Equal(0, Sql("SELECT EnviarMail FROM Albaran_EnvioMail WHERE IDRegistro = 2 AND MailError IS NOT NULL AND MailEnviado IS NULL"))
         End Using
@@ -86,7 +86,7 @@ Public Class BaseDeDatosTests
             Dim proceso As Process = programa.Iniciar("SQL ""SELECT Articulo, Cantidad FROM Albaran_Venta_Lineas""")
             Assert.True(proceso.WaitForExit(20000))
             Assert.Equal(0, proceso.ExitCode)
-            Dim correo = Assert.Single(Correos())
+            Dim correo As String = Assert.Single(Correos())
             Assert.Contains("Subject: INFORME", correo)
             Assert.Contains("X-RcptTo: jefe@localhost", correo)
             Assert.Contains("<TH>Articulo</TH>" & vbLf & "<TH>Cantidad</TH>" & vbLf & "</TR>" & vbLf & "<TR>" & vbLf & "<TD>C3</TD>" & vbLf & "<TD>8</TD>", Cuerpo(correo))

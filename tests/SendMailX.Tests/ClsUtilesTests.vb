@@ -18,7 +18,7 @@ Public Class ClsUtilesTests
 
     <Fact>
     Public Sub NTS_CrearDirectorioCreaLaCarpetaQueFalta()
-        Dim carpeta = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"), "sub")
+        Dim carpeta As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"), "sub")
         clsUtiles.NTS_CrearDirectorio(carpeta)
         Assert.True(Directory.Exists(carpeta))
     End Sub
@@ -28,11 +28,11 @@ Public Class ClsUtilesTests
         clsIni.Archivo = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".ini")
         File.WriteAllLines(clsIni.Archivo, {"[Parametros]", "DetectarTabla=False"})
         Using ventana As New frmSenderMail
-            Dim lista = CType(GetType(frmSenderMail).GetProperty("ListView1", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(ventana), ListView)
-            For Each destino In {"b", "c", "a"}
+            Dim lista As ListView = CType(GetType(frmSenderMail).GetProperty("ListView1", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(ventana), ListView)
+            For Each destino As String In {"b", "c", "a"}
                 lista.Items.Add(New ListViewItem({"", "", destino}))
             Next
-            Dim clic = Sub() GetType(ListView).GetMethod("OnColumnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(lista, {New ColumnClickEventArgs(2)})
+            Dim clic As Action = Sub() GetType(ListView).GetMethod("OnColumnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(lista, {New ColumnClickEventArgs(2)})
             clic()
             Assert.Equal({"a", "b", "c"}, lista.Items.Cast(Of ListViewItem).Select(Function(f) f.SubItems(2).Text))
             clic()

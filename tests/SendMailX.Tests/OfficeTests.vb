@@ -7,7 +7,7 @@ Public Class OfficeTests
             programa.Dejar("tres", "From:de@localhost", "To:para@localhost", "Asunto:Hola", "CC:", "CCO:", "", "", "", "Mensaje:linea 1", "linea 2")
             programa.Iniciar()
             Assert.True(Esperar(Function() programa.Ficheros("Enviado").Length = 2))
-            Dim mensaje = File.ReadAllText(Directory.GetFiles(Path.Combine(programa.Carpeta, "Outlook")).Single())
+            Dim mensaje As String = File.ReadAllText(Directory.GetFiles(Path.Combine(programa.Carpeta, "Outlook")).Single())
             Assert.Equal("To: para@localhost" & vbLf & "Subject: Hola" & vbLf & "Attachments: tres.txt" & vbLf & "Sent: False" & vbLf & vbLf & "linea 1<BR>linea 2", mensaje)
             Assert.Empty(Correos())
         End Using
@@ -20,7 +20,7 @@ Public Class OfficeTests
         grid.Columns.Add("Cantidad", "Cantidad")
         grid.Rows.Add("A1", 5)
         grid.Rows.Add("B2", 7)
-        Dim carpeta = Path.Combine(Path.GetDirectoryName(GetType(OfficeTests).Assembly.Location), "Excel")
+        Dim carpeta As String = Path.Combine(Path.GetDirectoryName(GetType(OfficeTests).Assembly.Location), "Excel")
         If Directory.Exists(carpeta) Then Directory.Delete(carpeta, True)
         Assert.True(clsUtiles.GridAExcel(grid))
         Assert.Equal("Articulo" & vbTab & "Cantidad" & vbLf & "A1" & vbTab & "5" & vbLf & "B2" & vbTab & "7" & vbLf, File.ReadAllText(Directory.GetFiles(carpeta).Single()))

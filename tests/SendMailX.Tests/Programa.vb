@@ -7,7 +7,7 @@ Public Class Servidores
     Private ReadOnly Smtp, SqlServer As Process
 
     Public Sub New()
-        For Each d In {"tmp", "new", "cur"}
+        For Each d As String In {"tmp", "new", "cur"}
             Directory.CreateDirectory(Path.Combine(Maildir, d))
         Next
         Smtp = Process.Start("/usr/bin/python3", "-m aiosmtpd -n -l 127.0.0.2:25 -c aiosmtpd.handlers.Mailbox " & Maildir)
@@ -16,7 +16,7 @@ Public Class Servidores
     End Sub
 
     ' Whether a server answers on the address and port.
-    Public Shared Function Escucha(direccion As String, puerto As Integer) As Boolean
+    Public Shared Function Escucha(ByVal direccion As String, ByVal puerto As Integer) As Boolean
         Try
             Using cliente As New Net.Sockets.TcpClient(direccion, puerto)
                 Return True
@@ -42,8 +42,8 @@ Public Module Escritorio
     Public ReadOnly Maildir As String = Path.Combine(Raiz, "Maildir")
     Public ReadOnly Compilado As String = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType(Programa).Assembly.Location), "../../../../../src/bin/Debug/net48"))
 
-    Public Function Esperar(condicion As Func(Of Boolean), Optional segundos As Integer = 20) As Boolean
-        Dim fin = Now.AddSeconds(segundos)
+    Public Function Esperar(ByVal condicion As Func(Of Boolean), Optional ByVal segundos As Integer = 20) As Boolean
+        Dim fin As Date = Now.AddSeconds(segundos)
         Do Until condicion() OrElse Now > fin
             Threading.Thread.Sleep(200)
         Loop
@@ -58,9 +58,9 @@ Public Module Escritorio
     Public Const Provider As String = "Data Source=127.0.0.1,14330;User ID=sa;Password=sa"
 
     ' Runs new SQL on the stand-in, the values as parameters @p0, @p1...
-    Public Function Sql(consulta As String, ParamArray valores() As Object) As Object
+    Public Function Sql(ByVal consulta As String, ParamArray valores() As Object) As Object
         Using conexion As New SqlClient.SqlConnection(Provider), comando As New SqlClient.SqlCommand(consulta, conexion)
-            For i = 0 To valores.Length - 1
+            For i As Integer = 0 To valores.Length - 1
                 comando.Parameters.AddWithValue("@p" & i, If(valores(i), DBNull.Value))
             Next
             conexion.Open()
@@ -68,24 +68,24 @@ Public Module Escritorio
         End Using
     End Function
 
-    Public Function Xdotool(argumentos As String) As String
-        Dim p = Process.Start(New ProcessStartInfo("xdotool", argumentos) With {.UseShellExecute = False, .RedirectStandardOutput = True})
-        Dim salida = p.StandardOutput.ReadToEnd()
+    Public Function Xdotool(ByVal argumentos As String) As String
+        Dim p As Process = Process.Start(New ProcessStartInfo("xdotool", argumentos) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        Dim salida As String = p.StandardOutput.ReadToEnd()
         p.WaitForExit()
         Return salida
     End Function
 
     ' The windows whose name (a control's text under Mono) fits the pattern.
-    Public Function Ventanas(nombre As String) As String()
+    Public Function Ventanas(ByVal nombre As String) As String()
         Return Xdotool("search --name """ & nombre & """").Split({vbLf}, StringSplitOptions.RemoveEmptyEntries)
     End Function
 
-    Public Sub Pulsar(nombre As String, Optional x As Integer = 5)
+    Public Sub Pulsar(ByVal nombre As String, Optional ByVal x As Integer = 5)
         Xdotool("mousemove --window " & Ventanas(nombre)(0) & " " & x & " 5 click 1")
     End Sub
 
     ' Types into the text box that stands x pixels right of the label: TextBoxes have no window name.
-    Public Sub Escribir(etiqueta As String, x As Integer, texto As String)
+    Public Sub Escribir(ByVal etiqueta As String, ByVal x As Integer, ByVal texto As String)
         Pulsar(etiqueta, x)
         Xdotool("key ctrl+a BackSpace type " & texto)
     End Sub
@@ -100,12 +100,12 @@ Public Class Programa
 
     Public Sub New(ParamArray lineas() As String)
         Directory.CreateDirectory(Path.Combine(Carpeta, "inis"))
-        For Each f In Directory.GetFiles(Compilado)
+        For Each f As String In Directory.GetFiles(Compilado)
             File.Copy(f, Path.Combine(Carpeta, Path.GetFileName(f)))
         Next
         File.Copy(Path.Combine(Path.GetDirectoryName(GetType(Programa).Assembly.Location), "Office.dll"), Path.Combine(Carpeta, "Office.dll"), True)
         File.WriteAllLines(Ini, New String() {"[Parametros]"}.Concat(lineas).Concat({"SMTP=127.0.0.2", "DetectarTabla=False", "Timer=1"}))
-        For Each f In Directory.GetFiles(Path.Combine(Maildir, "new"))
+        For Each f As String In Directory.GetFiles(Path.Combine(Maildir, "new"))
             File.Delete(f)
         Next
     End Sub
@@ -117,8 +117,8 @@ Public Class Programa
     End Property
 
     ' The names of the files in one of the program's folders.
-    Public Function Ficheros(subcarpeta As String) As String()
-        Dim ruta = Path.Combine(Carpeta, subcarpeta)
+    Public Function Ficheros(ByVal subcarpeta As String) As String()
+        Dim ruta As String = Path.Combine(Carpeta, subcarpeta)
         Return If(Directory.Exists(ruta), Directory.GetFiles(ruta).Select(Function(f) Path.GetFileName(f)).ToArray(), {})
     End Function
 
@@ -128,22 +128,22 @@ Public Class Programa
 
     ' Drops X.mailto (key:value lines after the attachment and final folder lines, ending in CR LF
     ' as on Windows) with its attachment X.txt in Envios\.
-    Public Sub Dejar(nombre As String, ParamArray lineas() As String)
-        Dim envios = Path.Combine(Carpeta, "Envios")
+    Public Sub Dejar(ByVal nombre As String, ParamArray lineas() As String)
+        Dim envios As String = Path.Combine(Carpeta, "Envios")
         Directory.CreateDirectory(envios)
         File.WriteAllText(Path.Combine(envios, nombre & ".txt"), "adjunto " & nombre)
         File.WriteAllText(Path.Combine(envios, nombre & ".mailto"), String.Join(vbCrLf, New String() {"Fichero:" & nombre & ".txt", "CarpetaFinal:"}.Concat(lineas)))
     End Sub
 
     ' Starts SendMailX.exe and waits for its window, or for its end when it opens none.
-    Public Function Iniciar(Optional argumentos As String = "") As Process
-        Dim p = Ejecutar("mono", "SendMailX.exe " & argumentos)
+    Public Function Iniciar(Optional ByVal argumentos As String = "") As Process
+        Dim p As Process = Ejecutar("mono", "SendMailX.exe " & argumentos)
         Esperar(Function() p.HasExited OrElse Ventanas("^Envio MAILS").Length > 0)
         Return p
     End Function
 
     ' Starts a program in the folder, to be ended with the test.
-    Public Function Ejecutar(archivo As String, argumentos As String) As Process
+    Public Function Ejecutar(ByVal archivo As String, ByVal argumentos As String) As Process
         Dim inicio As New ProcessStartInfo(archivo, argumentos) With {.WorkingDirectory = Carpeta, .UseShellExecute = False}
         inicio.EnvironmentVariables("MONO_IOMAP") = "all"
         Procesos.Add(Process.Start(inicio))
@@ -151,7 +151,7 @@ Public Class Programa
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        For Each p In Procesos.Where(Function(x) Not x.HasExited)
+        For Each p As Process In Procesos.Where(Function(x) Not x.HasExited)
             p.Kill()
             p.WaitForExit()
         Next

@@ -4,7 +4,7 @@ Public Class ShellTests
     <Fact>
     Public Sub UnCommandEjecutaSuProgramaSinSolaparseYUnoQueNoExisteDaError()
         Using programa As New Programa("EnviarMailAdmin=False")
-            Dim entrada = Path.Combine(programa.Carpeta, "ShellEntrada"), orden = Path.Combine(programa.Carpeta, "orden.txt")
+            Dim entrada As String = Path.Combine(programa.Carpeta, "ShellEntrada"), orden As String = Path.Combine(programa.Carpeta, "orden.txt")
             Directory.CreateDirectory(entrada)
             File.WriteAllText(Path.Combine(entrada, "a.command"), "/bin/sh" & vbCrLf & "-c ""sleep 2; echo a >> orden.txt""")
             programa.Iniciar()

@@ -26,7 +26,7 @@ Public Class VentanaTests
             Assert.True(Esperar(Function() Correos().Length = 1))
             Assert.Contains("Subject: Test Asunto", Correos()(0))
             Assert.Contains("X-RcptTo: nuevo@localhost", Correos()(0))
-            Dim ini = File.ReadAllText(programa.Ini)
+            Dim ini As String = File.ReadAllText(programa.Ini)
             Assert.Contains("TestMailTo=nuevo@localhost", ini)
             Assert.Contains("UsarOutLook=False", ini)
         End Using
@@ -39,19 +39,19 @@ Public Class VentanaTests
             Escribir("^Nombre de usuario", 180, "yo@ejemplo.example")
             Xdotool("key Tab")
             Pulsar("^Enviar mail de prueba")
-            Dim lineas = {"TestMailTo=yo@ejemplo.example", "TestMailFrom=yo@ejemplo.example", "SMTP=mail.ejemplo.example"}
+            Dim lineas As String() = {"TestMailTo=yo@ejemplo.example", "TestMailFrom=yo@ejemplo.example", "SMTP=mail.ejemplo.example"}
             Assert.True(Esperar(Function() lineas.All(Function(linea) File.ReadAllText(programa.Ini).Contains(linea))))
         End Using
     End Sub
 
     <Fact>
     Public Sub LasOpcionesSeGuardanAlCambiarYSeRecuperanAlArrancar()
-        Dim opciones = {"^Detectar archivos", "^Detectar peticiones", "^Detectar SHELL", "^Enviar 1 mail", "^Usar Outlook"}
-        Dim llaves = {"DetectarFicheros=", "DetectarTabla=", "DetectarShell=", "EnviarMailAdmin=", "UsarOutlook="}
+        Dim opciones As String() = {"^Detectar archivos", "^Detectar peticiones", "^Detectar SHELL", "^Enviar 1 mail", "^Usar Outlook"}
+        Dim llaves As String() = {"DetectarFicheros=", "DetectarTabla=", "DetectarShell=", "EnviarMailAdmin=", "UsarOutlook="}
         Using programa As New Programa("TestMailFrom=de@localhost", "Provider=" & Provider)
-            For Each valores In {New String() {"False", "True", "False", "False", "True"}, New String() {"True", "False", "True", "True", "False"}}
-                Dim proceso = programa.Iniciar()
-                For i = 0 To 4
+            For Each valores As String() In {New String() {"False", "True", "False", "False", "True"}, New String() {"True", "False", "True", "True", "False"}}
+                Dim proceso As Process = programa.Iniciar()
+                For i As Integer = 0 To 4
                     Pulsar(opciones(i))
                     Assert.True(Esperar(Function() File.ReadAllText(programa.Ini).Contains(llaves(i) & valores(i))))
                 Next
@@ -67,7 +67,7 @@ Public Class VentanaTests
             programa.Ejecutar("openbox", "")
             programa.Ejecutar("trayer", "--edge bottom --align right --widthtype pixel --width 100 --height 24")
             Assert.True(Esperar(Function() Ventanas("^panel$").Length > 0))
-            Dim proceso = programa.Iniciar()
+            Dim proceso As Process = programa.Iniciar()
             ' Until the first polling round: a window sent to the tray before it may leave a tray
             ' icon that answers no click (seen under Mono with trayer).
             Assert.True(Esperar(Function() Ventanas("procesos: [1-9]").Length = 1))
